@@ -1,0 +1,67 @@
+Public Class frmUpdater
+    Private Sub frmUpdater_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        If My.Computer.Registry.GetValue("HKEY_CURRENT_USER\ammo\update", "database", Nothing) = 1 Then
+            lblInfo.Text = "Importer database."
+            PictureBox1.Image = My.Resources.headerDatabase1
+            butUpdateDatabase.Visible = True
+            butUpdateDatabase.Left = butUpdateProgram.Left
+            butUpdateDatabase.Top = butUpdateProgram.Top
+            butUpdateProgram.Visible = False
+        End If
+
+        If My.Computer.Registry.GetValue("HKEY_CURRENT_USER\ammo\update", "program", Nothing) = 1 Then
+            Dim strVersion As String = System.IO.File.ReadAllText(strTempPath + "skyttecenteretversion2.txt")
+
+            butUpdateProgram.Visible = True
+            butUpdateProgram.Enabled = True
+            butUpdateDatabase.Visible = False
+
+            lblInfo.Text = "Tryk i 'Start opdatering', for at opdatere til version " & strVersion
+        End If
+    End Sub
+
+    Public Sub hentProgram()
+        Me.lblInfo.Refresh()
+        Me.Cursor = Cursors.WaitCursor
+
+        If My.Computer.Network.IsAvailable = True Then
+            Try
+                My.Computer.FileSystem.DeleteFile(strAppPath + "Skyttecenteret.exe")
+            Catch ex As Exception
+                ' file did not exist
+            Finally
+
+                Try
+                    My.Computer.Network.DownloadFile("http://updates.example/program/skyttecenteret2/Skyttecenteret.exe", strAppPath + "Skyttecenteret.exe", "", "", True, 60, True)
+
+                    Me.lblInfo.Text = "Opdatering hentet, starter Skyttecenteret."
+                    Me.lblInfo.Refresh()
+                    butUpdateProgram.Visible = False
+
+                Catch exe As Exception
+                End Try
+
+            End Try
+
+        Else
+            MsgBox("Der kunne ikke skabes forbindelse til internettet, opdatering kan ikke gennemføres.",
+                   MsgBoxStyle.Information, "Ingen internetforbindelse")
+        End If
+
+        Me.Cursor = Cursors.Default
+    End Sub
+
+    Private Sub butStart_Click(sender As Object, e As EventArgs) Handles butUpdateProgram.Click
+        installerFont()
+        lblInfo.Text = "Henter ny version af programmet. Vent venligst...."
+        hentProgram()
+        My.Computer.Registry.SetValue("HKEY_CURRENT_USER\ammo\update\", "program", 0)
+        My.Computer.Registry.SetValue("HKEY_CURRENT_USER\ammo\update\", "opdaterDatabase", 1)
+        System.Diagnostics.Process.Start(strAppPath + "Skyttecenteret.exe")
+        End
+    End Sub
+
+    Private Sub butUpdateDatabase_Click(sender As Object, e As EventArgs) Handles butUpdateDatabase.Click
+        restoreDatabaseManual()
+    End Sub
+End Class
