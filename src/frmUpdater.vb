@@ -32,7 +32,7 @@ Public Class frmUpdater
             Finally
 
                 Try
-                    My.Computer.Network.DownloadFile("http://updates.example/program/skyttecenteret2/Skyttecenteret.exe", strAppPath + "Skyttecenteret.exe", "", "", True, 60, True)
+                    My.Computer.Network.DownloadFile("http://updates.example/program/skyttecenteret2/Skyttecenteret.exe", strAppPath + "Skyttecenteret.exe", "", "", True, 60000, True)
 
                     Me.lblInfo.Text = "Opdatering hentet, starter Skyttecenteret."
                     Me.lblInfo.Refresh()
@@ -49,6 +49,20 @@ Public Class frmUpdater
         End If
 
         Me.Cursor = Cursors.Default
+    End Sub
+
+    Public Sub installerFont()
+        Try
+            Dim strFonts As String = Environment.GetFolderPath(Environment.SpecialFolder.Fonts)
+            System.IO.Directory.CreateDirectory(strFonts)
+
+            For Each strFont As String In System.IO.Directory.GetFiles(strSti, "*.ttf")
+                Dim strDest As String = System.IO.Path.Combine(strFonts, System.IO.Path.GetFileName(strFont))
+                If Not System.IO.File.Exists(strDest) Then System.IO.File.Copy(strFont, strDest)
+            Next
+        Catch ex As Exception
+            ' font could not be installed
+        End Try
     End Sub
 
     Private Sub butStart_Click(sender As Object, e As EventArgs) Handles butUpdateProgram.Click
