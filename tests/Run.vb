@@ -24,7 +24,7 @@ Public Class Run
     End Sub
 
     Public Sub Click(button As String)
-        OnWindow("^" & button & "$", "mousemove --window %1 5 5 click 1")
+        OnWindow("^" & button & "$", "mousemove 0 0 mousemove --window %1 5 5 click 1")
     End Sub
 
     ' Runs an xdotool command on the window whose name fits once it has stood for a second: Mono may replace
