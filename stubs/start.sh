@@ -9,10 +9,11 @@ root=$(cd "$(dirname "$0")/.." && pwd)
 tmp=${TMPDIR:-/tmp}
 WORK=${WORK:-$tmp/skyttecenteret}
 app=$WORK/app
-build() { echo "$root/$1/bin/Debug/net48/$2.exe"; }
+build() { echo "$root/$1/bin/Debug/net48/$(basename "$1").exe"; }
 [ -f "$root/tests/bin/Debug/net48/Tests.dll" ] || dotnet build "$root/tests" >&2
 mkdir -p "$app" "$WORK/data" "$WORK/server/program/skyttecenteret2"
 cp -r "$root/src/bin/Debug/net48/." "$app/"
+skyttecenteret=$(build stubs/Skyttecenteret)
 
 # HKEY_CURRENT_USER as Skyttecenteret leaves it; Mono keeps it under ~/.mono/registry
 registry() {
@@ -25,18 +26,18 @@ case "$1" in
 program)
   registry ammo/update program int 1
   printf %s "$2" > "$tmp/skyttecenteretversion2.txt"
-  cp "$(build stubs/Skyttecenteret Skyttecenteret)" "$WORK/server/program/skyttecenteret2/"
-  [ -f "$app/Skyttecenteret.exe" ] || cp "$(build stubs/Skyttecenteret Skyttecenteret)" "$app/"
+  cp "$skyttecenteret" "$WORK/server/program/skyttecenteret2/"
+  [ -f "$app/Skyttecenteret.exe" ] || cp "$skyttecenteret" "$app/"
   export http_proxy=http://127.0.0.1:8080
-  standin="mono $(build stubs/UpdateServer UpdateServer) $WORK/server 8080" port=8080 ;;
+  standin="mono $(build stubs/UpdateServer) $WORK/server 8080" port=8080 ;;
 database)
   registry ammo/update database int 1
   [ -f "$WORK/data/skyttecenteret" ] || echo "skyttecenteret database" > "$WORK/data/skyttecenteret"
   # a native Skyttecenteret.exe, so that the updater finds a process of that name
-  mkbundle --simple --no-machine-config --no-config -o "$app/Skyttecenteret.exe" "$(build stubs/Skyttecenteret Skyttecenteret)" > /dev/null
+  mkbundle --simple --no-machine-config --no-config -o "$app/Skyttecenteret.exe" "$skyttecenteret" > /dev/null
   echo "WORKGROUP:$(id -un):password" > "$WORK/ntlm-users"
   export NTLM_USER_FILE=$WORK/ntlm-users
-  standin="mono $(build stubs/SqlExpress SqlExpress) $WORK/data" port=1433 ;;
+  standin="mono $(build stubs/SqlExpress) $WORK/data" port=1433 ;;
 *)
   echo "usage: $0 program <version> | database" >&2; exit 2 ;;
 esac

@@ -69,7 +69,8 @@ Module SqlExpress
             header = reader.ReadBytes(8)
             If header.Length < 8 Then Return Nothing
             type = header(0)
-            message.Write(reader.ReadBytes(header(2) * 256 + header(3) - 8), 0, header(2) * 256 + header(3) - 8)
+            Dim body = reader.ReadBytes(header(2) * 256 + header(3) - 8)
+            message.Write(body, 0, body.Length)
         Loop Until (header(1) And 1) = 1
         Return message.ToArray()
     End Function
