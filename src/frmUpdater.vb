@@ -26,19 +26,22 @@ Public Class frmUpdater
 
         If My.Computer.Network.IsAvailable = True Then
             Try
-                My.Computer.FileSystem.DeleteFile(strAppPath + "Skyttecenteret.exe")
+                My.Computer.FileSystem.DeleteFile(strTempPath + "Skyttecenteret.exe")
             Catch ex As Exception
                 ' file did not exist
             Finally
 
                 Try
-                    My.Computer.Network.DownloadFile("http://updates.example/program/skyttecenteret2/Skyttecenteret.exe", strAppPath + "Skyttecenteret.exe", "", "", True, 60000, True)
+                    My.Computer.Network.DownloadFile("http://updates.example/program/skyttecenteret2/Skyttecenteret.exe", strTempPath + "Skyttecenteret.exe", "", "", True, 60000, True)
+                    My.Computer.FileSystem.MoveFile(strTempPath + "Skyttecenteret.exe", strAppPath + "Skyttecenteret.exe", True)
 
                     Me.lblInfo.Text = "Opdatering hentet, starter Skyttecenteret."
                     Me.lblInfo.Refresh()
                     butUpdateProgram.Visible = False
 
                 Catch exe As Exception
+                    MsgBox("Den nye version kunne ikke hentes, opdatering kan ikke gennemføres.",
+                           MsgBoxStyle.Information, "Opdatering fejlede")
                 End Try
 
             End Try

@@ -22,35 +22,41 @@ Module modDatabase
 
         If ofd.ShowDialog() = DialogResult.OK Then
             frmUpdater.Cursor = Cursors.WaitCursor
-            sletDatabase()
+            Try
+                sletDatabase(ofd.FileName)
 
-            ' vælg database:
-            strFilename = ofd.FileName
+                ' vælg database:
+                strFilename = ofd.FileName
 
-            Dim connectionString As String = "Server = " & System.Environment.MachineName &
-                "\SQLEXPRESS; " &
-                "Database = ;" &
-                "Integrated Security=True;" &
-                "Pooling=False"
+                Dim connectionString As String = "Server = " & System.Environment.MachineName &
+                    "\SQLEXPRESS; " &
+                    "Database = ;" &
+                    "Integrated Security=True;" &
+                    "Pooling=False"
 
-            Dim ds As New DataSet
+                Dim ds As New DataSet
 
-            ' Create new SqlConnection object.
-            conn = New System.Data.SqlClient.SqlConnection(connectionString)
+                ' Create new SqlConnection object.
+                conn = New System.Data.SqlClient.SqlConnection(connectionString)
 
-            ' Open the connection.
-            conn.Open()
+                ' Open the connection.
+                conn.Open()
 
-            Dim myQuery As String = "RESTORE DATABASE skyttecenteret FROM DISK = @disk"
+                Dim myQuery As String = "RESTORE DATABASE skyttecenteret FROM DISK = @disk"
 
-            Dim cmd As New SqlCommand(myQuery, conn)
-            cmd.CommandType = CommandType.Text
-            cmd.Parameters.AddWithValue("@disk", strFilename)
+                Dim cmd As New SqlCommand(myQuery, conn)
+                cmd.CommandType = CommandType.Text
+                cmd.Parameters.AddWithValue("@disk", strFilename)
 
-            cmd.ExecuteNonQuery()
-            cmd.Dispose()
-
-            conn.Close()
+                cmd.ExecuteNonQuery()
+                cmd.Dispose()
+            Catch ex As SqlException
+                frmUpdater.Cursor = Cursors.Default
+                MsgBox("Backup af database kunne ikke gennemføres." & vbNewLine & vbNewLine & ex.Message, MsgBoxStyle.Critical)
+                Return
+            Finally
+                conn.Close()
+            End Try
 
             MsgBox("Backup af database gennemført." & vbNewLine & vbNewLine & "Skyttecenteret genstartes.",
                    MsgBoxStyle.Information)
@@ -73,7 +79,7 @@ Module modDatabase
         End If
     End Sub
 
-    Private Sub sletDatabase()
+    Private Sub sletDatabase(strBackup As String)
         Dim connectionString As String = "Server = " & System.Environment.MachineName &
             "\SQLEXPRESS; " &
             "Database = ;" &
@@ -88,15 +94,23 @@ Module modDatabase
         ' Open the connection.
         conn.Open()
 
-        Dim myQuery As String = "DROP DATABASE skyttecenteret"
+        Try
+            ' the database is kept when the backup can't be read
+            Dim cmdVerify As New SqlCommand("RESTORE VERIFYONLY FROM DISK = @disk", conn)
+            cmdVerify.Parameters.AddWithValue("@disk", strBackup)
+            cmdVerify.ExecuteNonQuery()
+            cmdVerify.Dispose()
 
-        Dim cmd As New SqlCommand(myQuery, conn)
-        cmd.CommandType = CommandType.Text
+            Dim myQuery As String = "DROP DATABASE skyttecenteret"
 
-        cmd.ExecuteNonQuery()
-        cmd.Dispose()
+            Dim cmd As New SqlCommand(myQuery, conn)
+            cmd.CommandType = CommandType.Text
 
-        conn.Close()
+            cmd.ExecuteNonQuery()
+            cmd.Dispose()
+        Finally
+            conn.Close()
+        End Try
     End Sub
 
 End Module

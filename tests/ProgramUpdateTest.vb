@@ -17,14 +17,19 @@ Public Class ProgramUpdateTest
         End Using
     End Sub
 
-    <Fact>
-    Public Sub WithoutNetworkKeepsAndStartsTheOldProgram()
+    ' With no network, or when the server has no new version, the old program stays and is started.
+    <Theory>
+    <InlineData("down", "Ingen internetforbindelse")>
+    <InlineData("up", "Opdatering fejlede")>
+    Public Sub WithoutTheNewVersionKeepsAndStartsTheOldProgram(network As String, message As String)
         Using run As New Run()
             Dim old = Path.Combine(Run.Root, "stubs/Skyttecenteret/bin/Debug/net48/Skyttecenteret.exe")
             File.Copy(old, Path.Combine(run.App, "Skyttecenteret.exe"))
-            run.Start("program 2.5", network:="down")
+            run.Start("program 2.5", network)
+            run.OnWindow("Skyttecenteret updater", "")
+            File.Delete(Path.Combine(run.Work, "server/program/skyttecenteret2/Skyttecenteret.exe"))
             run.Click("Start opdatering")
-            run.OnWindow("Ingen internetforbindelse", "")
+            run.OnWindow(message, "")
             run.Click("OK")
 
             Assert.True(run.Ended(60000))

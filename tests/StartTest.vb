@@ -20,5 +20,7 @@ Public Class StartTest
             Assert.True(form.Controls("butUpdateDatabase").Visible)
             Assert.Equal(form.Controls("butUpdateProgram").Location, form.Controls("butUpdateDatabase").Location)
         End Using
+        ' lets Mono take the windows off the display, where the other tests look for buttons of these names
+        Windows.Forms.Application.DoEvents()
     End Sub
 End Class

@@ -1,6 +1,7 @@
 ' Stand-in for SQL Server Express, instance SQLEXPRESS: the SQL Browser answer on UDP 127.0.0.1:1434 and TDS
 ' on TCP 127.0.0.1:1433 (PRELOGIN without encryption, LOGIN7 taken with no sign-in check, SQL batches, RPC
-' sp_executesql with nvarchar parameters). Each database is a file in the data folder: SqlExpress.exe <folder>
+' sp_executesql with nvarchar parameters). Each database is a file in the data folder, restored from a backup
+' file that begins with TAPE: SqlExpress.exe <folder>
 Module SqlExpress
     Const TdsPort As Integer = 1433
     Dim dataFolder As String
@@ -97,7 +98,7 @@ Module SqlExpress
 
     Sub Execute(reply As BinaryWriter, sql As String, values As Dictionary(Of String, String))
         Dim drop = Regex.Match(sql, "^\s*DROP\s+DATABASE\s+\[?(\w+)\]?\s*;?\s*$", RegexOptions.IgnoreCase)
-        Dim restore = Regex.Match(sql, "^\s*RESTORE\s+DATABASE\s+\[?(\w+)\]?\s+FROM\s+DISK\s*=\s*(?:N?'((?:[^']|'')*)'|(@\w+))\s*;?\s*$", RegexOptions.IgnoreCase)
+        Dim restore = Regex.Match(sql, "^\s*RESTORE\s+(?:DATABASE\s+\[?(\w+)\]?|VERIFYONLY)\s+FROM\s+DISK\s*=\s*(?:N?'((?:[^']|'')*)'|(@\w+))\s*;?\s*$", RegexOptions.IgnoreCase)
         If drop.Success Then
             Dim database = Path.Combine(dataFolder, drop.Groups(1).Value)
             If Not File.Exists(database) Then
@@ -110,14 +111,21 @@ Module SqlExpress
             If restore.Groups(3).Success AndAlso (values Is Nothing OrElse Not values.TryGetValue(restore.Groups(3).Value, disk)) Then
                 Throw New Exception("Must declare the scalar variable """ & restore.Groups(3).Value & """.")
             End If
+            Dim backup As Byte()
             Try
-                File.Copy(disk, Path.Combine(dataFolder, restore.Groups(1).Value), True)
+                backup = File.ReadAllBytes(disk)
             Catch ex As Exception
                 Fail(reply, 3201, 16, "Cannot open backup device '" & disk & "'. Operating system error: " & ex.Message)
                 Return
             End Try
+            ' A backup is a tape format media: it begins with the TAPE block.
+            If backup.Length < 4 OrElse Encoding.ASCII.GetString(backup, 0, 4) <> "TAPE" Then
+                Fail(reply, 3241, 16, "The media family on device '" & disk & "' is incorrectly formed. SQL Server cannot process this media family.")
+                Return
+            End If
+            If restore.Groups(1).Success Then File.WriteAllBytes(Path.Combine(dataFolder, restore.Groups(1).Value), backup)
         Else
-            Throw New Exception("This server knows only DROP DATABASE and RESTORE DATABASE ... FROM DISK.")
+            Throw New Exception("This server knows only DROP DATABASE, RESTORE DATABASE ... FROM DISK and RESTORE VERIFYONLY FROM DISK.")
         End If
         Done(reply, 0)
     End Sub
