@@ -3,14 +3,7 @@ Public Class DatabaseImportTest
     <Fact>
     Public Sub RestoresTheChosenBackupAndStartsSkyttecenteret()
         Using run As New Run()
-            Dim backup = Path.Combine(run.Folder, "mine.bak")
-            File.WriteAllText(backup, "TAPE backup of the database")
-            run.Start("database")
-            run.Click("Start import")
-            run.OnWindow("databasefil", "mousemove --window %1 100 10 type " & backup)
-            run.Click("Open")
-            run.OnWindow("^SkyttecenteretUpdater$", "")
-            run.Click("OK")
+            ImportBackup(run, "TAPE backup of the database")
 
             Assert.True(run.Ended(60000))
             Assert.Equal("TAPE backup of the database", File.ReadAllText(Path.Combine(run.Work, "data/skyttecenteret")))
@@ -22,19 +15,24 @@ Public Class DatabaseImportTest
     <Fact>
     Public Sub AnUnreadableBackupKeepsTheDatabase()
         Using run As New Run()
-            Dim backup = Path.Combine(run.Folder, "corrupt.bak")
-            File.WriteAllText(backup, "not a backup")
-            run.Start("database")
-            run.Click("Start import")
-            run.OnWindow("databasefil", "mousemove --window %1 100 10 type " & backup)
-            run.Click("Open")
-            run.OnWindow("^SkyttecenteretUpdater$", "")
-            run.Click("OK")
+            ImportBackup(run, "not a backup")
 
             Assert.False(run.Ended(5000))
             Assert.Equal("skyttecenteret database" & vbLf, File.ReadAllText(Path.Combine(run.Work, "data/skyttecenteret")))
             Assert.Equal("1", run.Flag("database"))
         End Using
+    End Sub
+
+    ' Chooses a backup file of this text in "Start import", then answers the message that follows.
+    Private Sub ImportBackup(run As Run, text As String)
+        Dim backup = Path.Combine(run.Folder, "chosen.bak")
+        File.WriteAllText(backup, text)
+        run.Start("database")
+        run.Click("Start import")
+        run.OnWindow("databasefil", "mousemove --window %1 100 10 type " & backup)
+        run.Click("Open")
+        run.OnWindow("^SkyttecenteretUpdater$", "")
+        run.Click("OK")
     End Sub
 
     <Fact>
