@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Reflection
-Imports System.IO.Compression
 Imports System.Data.SqlClient
 
 Module modDatabase
@@ -33,8 +32,6 @@ Module modDatabase
                     "Database = ;" &
                     "Integrated Security=True;" &
                     "Pooling=False"
-
-                Dim ds As New DataSet
 
                 ' Create new SqlConnection object.
                 conn = New System.Data.SqlClient.SqlConnection(connectionString)
@@ -85,8 +82,6 @@ Module modDatabase
             "Database = ;" &
             "Integrated Security=True;" &
             "Pooling=False"
-
-        Dim ds As New DataSet
 
         ' Create new SqlConnection object.
         conn = New System.Data.SqlClient.SqlConnection(connectionString)
