@@ -11,7 +11,6 @@ Module modDatabase
 
     Sub restoreDatabaseManual()
         Dim ofd As New OpenFileDialog()
-        Dim strFilename As String
 
         ofd.Title = "Vælg databasefil (skyttecenteret.bak)"
         ofd.InitialDirectory = strSti
@@ -23,9 +22,6 @@ Module modDatabase
             frmUpdater.Cursor = Cursors.WaitCursor
             Try
                 sletDatabase(ofd.FileName)
-
-                ' vælg database:
-                strFilename = ofd.FileName
 
                 Dim connectionString As String = "Server = " & System.Environment.MachineName &
                     "\SQLEXPRESS; " &
@@ -43,7 +39,7 @@ Module modDatabase
 
                 Dim cmd As New SqlCommand(myQuery, conn)
                 cmd.CommandType = CommandType.Text
-                cmd.Parameters.AddWithValue("@disk", strFilename)
+                cmd.Parameters.AddWithValue("@disk", ofd.FileName)
 
                 cmd.ExecuteNonQuery()
                 cmd.Dispose()
