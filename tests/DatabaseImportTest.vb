@@ -1,4 +1,4 @@
-' Job 3: "Start import", with the SQL Server Express stand-in.
+' The database import ("Start import"), with the SQL Server Express stand-in.
 Public Class DatabaseImportTest
     <Fact>
     Public Sub RestoresTheChosenBackupAndStartsSkyttecenteret()

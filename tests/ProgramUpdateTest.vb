@@ -1,4 +1,4 @@
-' Job 2: "Start opdatering", with the update server stand-in behind http_proxy.
+' The program update ("Start opdatering"), with the update server stand-in behind http_proxy.
 Public Class ProgramUpdateTest
     <Fact>
     Public Sub ReplacesTheProgramInstallsTheFontAndStartsTheNewProgram()

@@ -1,4 +1,4 @@
-' Job 1: the window that the updater opens for the flag that Skyttecenteret left, through the real frmUpdater.
+' The window that the updater opens for the flag that Skyttecenteret left, through the real frmUpdater.
 Public Class StartTest
     <Fact>
     Public Sub ShowsTheTextAndTheOneButtonOfTheFlag()
